@@ -26,7 +26,7 @@ Public Class Form1
     Declare Auto Sub GetNativeSystemInfo Lib "kernel32.dll" (ByRef lpSystemInfo As SYSTEM_INFO)
 
     Public Shared Function IsPlatformX64() As Boolean
-        Dim hasPassed32bit As Boolean = False
+        Dim is64Bit As Boolean = False
         Dim version As OperatingSystem = Environment.OSVersion
         Dim systemInfo As SYSTEM_INFO
 
@@ -38,13 +38,13 @@ Public Class Form1
             ' get the x86 package.
             Select Case systemInfo.wProcessorArchitecture
                 Case PROCESSOR_ARCHITECTURE_IA64
-                    hasPassed32bit = True
+                    is64Bit = True
                 Case PROCESSOR_ARCHITECTURE_AMD64
-                    hasPassed32bit = True
+                    is64Bit = True
             End Select
         End If
 
-        Return hasPassed32bit
+        Return is64Bit
     End Function
 
     Public Function GetOSVersion() As String
