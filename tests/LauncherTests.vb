@@ -7,7 +7,9 @@ Public Class LauncherTests
             Dim ended As Boolean = run.WaitForExit(60000)
             If Not ended Then run.Kill()
             Assert.True(ended)
-            Assert.Equal("", run.StandardOutput.ReadToEnd() & run.StandardError.ReadToEnd())
+            ' Mono's X11 keyboard set-up prints this line at random, whatever the program does.
+            Dim output As String = run.StandardOutput.ReadToEnd() & run.StandardError.ReadToEnd()
+            Assert.Equal("", output.Replace("Could not set X locale modifiers" & vbLf, ""))
             Assert.Equal(0, run.ExitCode)
         End Using
     End Sub
