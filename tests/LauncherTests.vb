@@ -1,3 +1,6 @@
+' Form1Tests sets Environment.OSVersion, which Mono's Process reads too, so no two tests run at once.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 Public Class LauncherTests
     <Fact>
     Public Sub RunStartsNothingHereAndEnds()
@@ -15,7 +18,6 @@ Public Class LauncherTests
     End Sub
 End Class
 
-' Every test that reads or sets Environment.OSVersion stays in this class, so none runs beside another.
 Public Class Form1Tests
     Private Shared ReadOnly CachedOS As FieldInfo = GetType(Environment).GetField("os", BindingFlags.NonPublic Or BindingFlags.Static)
 
